@@ -23,21 +23,23 @@ Public Class ViewerTests
     Private Shared Function Page(data As Byte(), lang As String, ParamArray rest As String()) As String
         Dim file As String = Path.GetTempFileName()
         IO.File.WriteAllBytes(file, data)
-        Dim p As Process = Start(lang, {file}.Concat(rest).ToArray())
-        Dim reading As Task(Of String) = Task.Run(
-            Function()
-                Dim sb As New StringBuilder
-                Dim line As String = p.StandardOutput.ReadLine()
-                Do Until line Is Nothing OrElse line.Contains("LEAVE: " & Traced)
-                    sb.AppendLine(line)
-                    line = p.StandardOutput.ReadLine()
-                Loop
-                Return sb.ToString()
-            End Function)
-        reading.Wait(TimeSpan.FromSeconds(60))
-        If Not p.HasExited Then Process.GetProcessById(p.Id).Kill()
+        Dim text As String
+        Using p As Process = Start(lang, {file}.Concat(rest).ToArray())
+            Dim reading As Task(Of String) = Task.Run(
+                Function()
+                    Dim sb As New StringBuilder
+                    Dim line As String = p.StandardOutput.ReadLine()
+                    Do Until line Is Nothing OrElse line.Contains("LEAVE: " & Traced)
+                        sb.AppendLine(line)
+                        line = p.StandardOutput.ReadLine()
+                    Loop
+                    Return sb.ToString()
+                End Function)
+            reading.Wait(TimeSpan.FromSeconds(60))
+            If Not p.HasExited Then p.Kill()
+            text = reading.Result
+        End Using
         IO.File.Delete(file)
-        Dim text As String = reading.Result
         Dim first As Integer = text.IndexOf(":", text.IndexOf("[STRING:0x")) + 1
         first = text.IndexOf(":", first) + 1
         Return text.Substring(first, text.IndexOf("])", first) - first)
