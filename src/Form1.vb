@@ -46,7 +46,7 @@ Public Class Form1
             i = ss.Length
             sb.Append(("<html><head>" _
                 & ("<meta http-equiv=""Content-Type"" content=""text/html; charset=" & strcode & """>" _
-                & ("<style type=""text/css""><!-- td {vertical-align:top;line-height:30px;writing-mode: tb-rl;  direction: ltr; } .cno {height:3em;virtical-align:bottom;direction: rtl;background-color:#ccccff;border-bottom:1px dotted green } .cdt {height:20em;}--></style></head>" _
+                & ("<style type=""text/css""><!-- td {vertical-align:top;line-height:30px;writing-mode: tb-rl;  direction: ltr; } .cno {height:3em;vertical-align:bottom;direction: rtl;background-color:#ccccff;border-bottom:1px dotted green } .cdt {height:20em;}--></style></head>" _
                         & ("<body onload=""window.scroll(9999999,0);"" style=""margin-top:0px;""><div style=""height:25em;""><table border=""0"" cellspacing=""0"" style=""height:25em;"">")))))
             sb.Append("<tr>")
             For j As Integer = (i - 1) To 0 Step -1
