@@ -19,7 +19,7 @@ Public Class ViewerTests
         Return Process.Start(info)
     End Function
 
-    ' Writes the file, runs the viewer on it and returns the page it set; the process is ended by its id.
+    ' Writes the file, runs the viewer on it and returns the page it set; the viewer is then killed.
     Private Shared Function Page(data As Byte(), lang As String, ParamArray rest As String()) As String
         Dim file As String = Path.GetTempFileName()
         IO.File.WriteAllBytes(file, data)
