@@ -4,7 +4,7 @@ Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim OneLine As String
+        Dim encodingArg As String
         Dim mode As String
         Dim code As System.Text.Encoding
         Dim strcode As String
@@ -24,18 +24,18 @@ Public Class Form1
         Me.Text = args(1)
         mode = "0"
 
-        OneLine = "1"
+        encodingArg = "1"
         If args.Length > 2 Then
             mode = args(2)
         End If
         If args.Length > 3 Then
-            OneLine = args(3)
+            encodingArg = args(3)
         End If
         code = System.Text.Encoding.UTF8
         strcode = "utf-8"
-        ' Despite its name, OneLine holds the third option; only "6" picks UTF-8. Encoding.Default
-        ' is the system ANSI code page, while the meta tag always claims shift-jis.
-        If OneLine <> "6" Then
+        ' Only "6" picks UTF-8. Encoding.Default is the system ANSI code page, while the meta tag
+        ' always claims shift-jis.
+        If encodingArg <> "6" Then
             code = System.Text.Encoding.Default
             strcode = "shift-jis"
         End If
