@@ -40,24 +40,21 @@ Public Class Form1
             strcode = "shift-jis"
         End If
         If mode <> "0" Then
-            Dim ss As String()
-            Dim i As Integer
-            ss = System.IO.File.ReadAllLines(args(1), code)
-            i = ss.Length
-            sb.Append(("<html><head>" _
-                & ("<meta http-equiv=""Content-Type"" content=""text/html; charset=" & strcode & """>" _
-                & ("<style type=""text/css""><!-- td {vertical-align:top;line-height:30px;writing-mode: tb-rl;  direction: ltr; } .cno {height:3em;vertical-align:bottom;direction: rtl;background-color:#ccccff;border-bottom:1px dotted green } .cdt {height:20em;}--></style></head>" _
-                        & ("<body onload=""window.scroll(9999999,0);"" style=""margin-top:0px;""><div style=""height:25em;""><table border=""0"" cellspacing=""0"" style=""height:25em;"">")))))
+            Dim lines As String() = System.IO.File.ReadAllLines(args(1), code)
+            sb.Append("<html><head>" _
+                & "<meta http-equiv=""Content-Type"" content=""text/html; charset=" & strcode & """>" _
+                & "<style type=""text/css""><!-- td {vertical-align:top;line-height:30px;writing-mode: tb-rl;  direction: ltr; } .cno {height:3em;vertical-align:bottom;direction: rtl;background-color:#ccccff;border-bottom:1px dotted green } .cdt {height:20em;}--></style></head>" _
+                & "<body onload=""window.scroll(9999999,0);"" style=""margin-top:0px;""><div style=""height:25em;""><table border=""0"" cellspacing=""0"" style=""height:25em;"">")
             sb.Append("<tr>")
-            For j As Integer = (i - 1) To 0 Step -1
+            For j As Integer = lines.Length - 1 To 0 Step -1
                 sb.Append("<td class=""cno"">" & (j + 1) & "</td>")
             Next
             sb.Append("</tr><tr>")
             ' Cells use the same reversed order as the numbers above, offset by one for the
             ' zero-based array.
-            For j As Integer = i To 1 Step -1
+            For j As Integer = lines.Length To 1 Step -1
                 ' ChrW(12288) is the ideographic space, used as a full-width indent.
-                sb.Append("<td class=""cdt"">" & ChrW(12288) & System.Net.WebUtility.HtmlEncode(ss(j - 1)) & "</td>")
+                sb.Append("<td class=""cdt"">" & ChrW(12288) & System.Net.WebUtility.HtmlEncode(lines(j - 1)) & "</td>")
             Next
             Me.Width = 800
             Me.Height = 473
@@ -79,7 +76,7 @@ Public Class Form1
                       & "<table border=""0"" cellspacing=""0"">")
             ' An empty file gives an empty table.
             Do While objReader.Peek() >= 0
-                sb.Append("<tr><td class=""tdx"">" & linecount & "</td>" & "<td>" & ChrW(12288) & System.Net.WebUtility.HtmlEncode(objReader.ReadLine()) & "</td></tr>" & Environment.NewLine)
+                sb.Append("<tr><td class=""tdx"">" & linecount & "</td><td>" & ChrW(12288) & System.Net.WebUtility.HtmlEncode(objReader.ReadLine()) & "</td></tr>" & Environment.NewLine)
                 linecount = linecount + 1
             Loop
             sb.Append("</table></body></html>")
